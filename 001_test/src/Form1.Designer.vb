@@ -25,7 +25,7 @@ Partial Class Form1
         Me.components = New System.ComponentModel.Container
         Me._BGWt = New System.ComponentModel.BackgroundWorker
         Me._LV = New OzTNLV.OzTNLV
-        Me._PB = New OzPB.OzPB
+        Me._PB = New OzPB
         Me._SC1 = New System.Windows.Forms.SplitContainer
         Me._B1 = New System.Windows.Forms.Button
         Me._B2 = New System.Windows.Forms.Button
@@ -118,8 +118,6 @@ Partial Class Form1
         Me._PB.OzRotateLeft = False
         Me._PB.OzRotateRight = False
         Me._PB.OzSelectedRectangle = New System.Drawing.Rectangle(0, 0, 0, 0)
-        Me._PB.OzSelectedRectangleColor = System.Drawing.Color.Empty
-        Me._PB.OzSelectedRectangleWidth = 0
         Me._PB.OzSrcBitmap = Nothing
         Me._PB.Size = New System.Drawing.Size(547, 310)
         Me._PB.TabIndex = 1
@@ -306,7 +304,7 @@ Partial Class Form1
     End Sub
     Friend WithEvents _BGWt As System.ComponentModel.BackgroundWorker
     Friend WithEvents _LV As OzTNLV.OzTNLV
-    Friend WithEvents _PB As OzPB.OzPB
+    Friend WithEvents _PB As OzPB
     Friend WithEvents _SC1 As System.Windows.Forms.SplitContainer
     Friend WithEvents _SC2 As System.Windows.Forms.SplitContainer
     Friend WithEvents _Sts As System.Windows.Forms.StatusStrip

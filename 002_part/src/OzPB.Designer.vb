@@ -1,5 +1,22 @@
 Partial Class OzPB
 
+    ''' <summary>
+    ''' Ends the _BGW loop: the cancel request is seen once the loop is woken.
+    ''' </summary>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing Then
+                _BGW.CancelAsync()
+                SyncLock _LockObj1
+                    System.Threading.Monitor.Pulse(_LockObj1)
+                End SyncLock
+                If components IsNot Nothing Then components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
     Private Sub InitializeComponent()
         Try
             Me.components = New System.ComponentModel.Container()

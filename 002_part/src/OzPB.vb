@@ -6,6 +6,7 @@ Imports System.ComponentModel
 
 Partial Public Class OzPB
     Inherits PictureBox
+    Implements ISupportInitialize
 
     Public Event OzImageFileChanged(ByVal sender As Object, ByVal e As OzImageFileChangedEventArgs)
     Public Event OzDisplayedRectangleChanged(ByVal sender As Object, ByVal e As OzDisplayedRectangleChangedEventArgs)
@@ -78,9 +79,9 @@ Partial Public Class OzPB
     Public Declare Function BitBlt Lib "gdi32.dll" (ByVal hDestDC As IntPtr, ByVal x As Integer, ByVal y As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer, ByVal hSrcDC As IntPtr, ByVal xSrc As Integer, ByVal ySrc As Integer, ByVal dwRop As Integer) As Integer
     Public Declare Function ReleaseDC Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal hdc As IntPtr) As IntPtr
     Public Declare Function DeleteObject Lib "gdi32.dll" (ByVal hObject As IntPtr) As Integer
-    Public Declare Function CreateFile Lib "kernel32.dll" Alias "CreateFileA" (ByRef FileName As String, ByVal desiredAccess As Integer, ByVal ShareMode As Integer, ByVal SecurityAtributes As Integer, ByVal CreateDisposition As Integer, ByVal FlagsAndAttributes As Integer, ByVal TemplateFile As Integer) As IntPtr
-    Public Declare Function CreateFileS Lib "kernel32.dll" Alias "CreateFileA" (ByRef FileName As String, ByVal desiredAccess As Integer, ByVal ShareMode As Integer, ByVal SecurityAtributes As Integer, ByVal CreateDisposition As Integer, ByVal FlagsAndAttributes As Integer, ByVal TemplateFile As Integer) As Microsoft.Win32.SafeHandles.SafeFileHandle
-    Public Declare Function CreateFileMapping Lib "kernel32.dll" Alias "CreateFileMappingA" (ByVal hFile As Integer, ByVal FileMapingAttributes As Integer, ByVal Protect As Integer, ByVal MaximumSizeHight As Integer, ByVal MaximumSizeLow As Integer, ByRef _Name As String) As Integer
+    Public Declare Function CreateFile Lib "kernel32.dll" Alias "CreateFileA" (ByVal FileName As String, ByVal desiredAccess As Integer, ByVal ShareMode As Integer, ByVal SecurityAtributes As Integer, ByVal CreateDisposition As Integer, ByVal FlagsAndAttributes As Integer, ByVal TemplateFile As Integer) As IntPtr
+    Public Declare Function CreateFileS Lib "kernel32.dll" Alias "CreateFileA" (ByVal FileName As String, ByVal desiredAccess As Integer, ByVal ShareMode As Integer, ByVal SecurityAtributes As Integer, ByVal CreateDisposition As Integer, ByVal FlagsAndAttributes As Integer, ByVal TemplateFile As Integer) As Microsoft.Win32.SafeHandles.SafeFileHandle
+    Public Declare Function CreateFileMapping Lib "kernel32.dll" Alias "CreateFileMappingA" (ByVal hFile As Integer, ByVal FileMapingAttributes As Integer, ByVal Protect As Integer, ByVal MaximumSizeHight As Integer, ByVal MaximumSizeLow As Integer, ByVal _Name As String) As Integer
     Public Declare Function MapViewOfFile Lib "kernel32.dll" (ByVal hFileMappingObject As Integer, ByVal DesiredAccess As Integer, ByVal FileOffsetHigh As Integer, ByVal FileOffsetLow As Integer, ByVal NumberOfBytesToMap As Integer) As IntPtr
     Public Declare Function UnmapViewOfFile Lib "kernel32.dll" (ByVal BaseAddress As IntPtr) As Integer
     Public Declare Function CloseHandle Lib "kernel32.dll" (ByVal hObject As Integer) As Integer
@@ -218,6 +219,99 @@ Partial Public Class OzPB
     Private _Shell As IWshRuntimeLibrary.WshShell
 
     Public _SelMode As _EnumSelMode
+
+    ''' <summary>
+    ''' Creates what the control works with before InitializeComponent, attaches the handlers that
+    ''' have no Handles clause and starts _BGW, whose loop serves every mouse-up. The defaults are the
+    ''' ones Reset stores; _InitEnd then lets the stored values take effect.
+    ''' </summary>
+    Public Sub New()
+        Try
+            ' Shortcuts pass the extension tests of OzImageFile and _MakeOrgImg only through ".lnk".
+            _ExtList = New String() {".bmp", ".jpg", ".jpeg", ".png", ".gif", ".tif", ".tiff", ".lnk"}
+            _SPI = New OzSPI.OzSpi
+            _SPIExtList = _SPI.OzExtensions
+            _SpiEnb = _SPI.OzEnabled
+            _Shell = New IWshRuntimeLibrary.WshShell
+            _Opt = New Ionic.Zip.ReadOptions
+            _LockObj1 = New Object
+            _IL = New ImageList
+            _CurRectCol = Color.Red
+            _CurRectWidth = 1
+            _CurPen = New Pen(_CurRectCol, _CurRectWidth)
+            _GripCol = Color.Red
+            _CurBrush = New SolidBrush(_GripCol)
+            _GripSize = 6
+            _NearSize = 10
+            _GripRect = New Rectangle(7) {}
+            _GripNearRect = New Rectangle(7) {}
+            _GripPos = -1
+            _ModBMP = New Bitmap(1, 1)
+            _ImgFile = ""
+            _Comment = ""
+            _OutFit = True
+            _AlignCenterHight = True
+            _AlignCenterWidth = True
+            _RotN = True
+            _Alpha = 1
+            _CurScale = 1
+            InitializeComponent()
+            ' A PictureBox takes no focus by itself, and the keys reach _Me_KeyDown only with focus.
+            SetStyle(ControlStyles.Selectable, True)
+            AddHandler MyBase.MouseDown, AddressOf _Me_MouseDown
+            AddHandler MyBase.MouseMove, AddressOf _Me_MouseMove
+            AddHandler MyBase.MouseUp, AddressOf _Me_MouseUp
+            AddHandler MyBase.MouseWheel, AddressOf _Me_MouseWheel
+            AddHandler MyBase.PreviewKeyDown, AddressOf _Me_KeyDown
+            AddHandler MyBase.Resize, AddressOf Me_Resize
+            AddHandler MyBase.DragLeave, AddressOf Me_DragLeave
+            Me_Resize(Me, EventArgs.Empty)
+            _BGW.RunWorkerAsync()
+            _InitEnd()
+        Catch ex As Exception
+            _LogOut(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A host's designer sets the properties between BeginInit and EndInit, where they are only
+    ''' stored (see OzImageFile); EndInit makes them take effect.
+    ''' </summary>
+    Private Sub _BeginInit() Implements ISupportInitialize.BeginInit
+        _Inzed = False
+    End Sub
+    Private Sub _EndInit() Implements ISupportInitialize.EndInit
+        _InitEnd()
+    End Sub
+
+    ''' <summary>
+    ''' Opens the gate of the setters and applies what was stored while it was shut: menu checks,
+    ''' menu items, drop handlers, comment label and pen, then the image. Running it twice does no
+    ''' harm, which matters because InitializeComponent calls EndInit on the control itself.
+    ''' </summary>
+    Private Sub _InitEnd()
+        Try
+            _Inzed = True
+            _SetMenuChecks()
+            OzAllowMenu = _AllowMenu
+            OzAllowReset = _AllowReset
+            OzAllowClear = _AllowClr
+            OzAllowCopyClipBoard = _AllowCopy
+            OzAllowPaste = _AllowPst
+            OzNormalDrop = _NormalDrop
+            OzDotLine = _DotLine
+            OzEnableComment = _AllowComment
+            OzEnableTooltip = _AllowToolTip
+            ' Color.Empty, as a designer writes it, keeps the control's own colours.
+            If _GripCol.IsEmpty = False Then _CurBrush = New SolidBrush(_GripCol)
+            If _CommentCol.IsEmpty = False Then _L_Comment.ForeColor = _CommentCol
+            If _CommentFont IsNot Nothing Then _L_Comment.Font = _CommentFont
+            OzImageFile = _ImgFile
+            If _DspRect.Width > 0 AndAlso _DspRect.Height > 0 Then OzDisplayRectangle = _DspRect
+        Catch ex As Exception
+            _LogOut(ex)
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Path of the image being shown. Besides file paths it accepts "" (no image), "#" (image from
@@ -584,6 +678,9 @@ Partial Public Class OzPB
                     RemoveHandler MyBase.DragEnter, AddressOf Me_DragEnter
                     RemoveHandler MyBase.DragDrop, AddressOf Me_DragDrop
                 Else
+                    ' Removed first, so the pair stays attached once however often False is set.
+                    RemoveHandler MyBase.DragEnter, AddressOf Me_DragEnter
+                    RemoveHandler MyBase.DragDrop, AddressOf Me_DragDrop
                     AddHandler MyBase.DragEnter, AddressOf Me_DragEnter
                     AddHandler MyBase.DragDrop, AddressOf Me_DragDrop
                 End If
@@ -1605,7 +1702,7 @@ Partial Public Class OzPB
                 Try
                     ' Text before the first "::" is the archive path.
                     Dim _ZipPath As String = _ImgFile.Substring(0, _ImgFile.IndexOf("::"))
-                    Dim _EntryName As String = _ImgFile.Substring(_ImgFile.IndexOf("::") + 3)
+                    Dim _EntryName As String = _ImgFile.Substring(_ImgFile.IndexOf("::") + 2)
                     Using _ZipObj As Object = Ionic.Zip.ZipFile.Read(_ZipPath, _Opt)
                         Dim _Entry As Ionic.Zip.ZipEntry = CType(_ZipObj(_EntryName), Ionic.Zip.ZipEntry)
                         ' A missing entry keeps the previous image.
@@ -2663,6 +2760,436 @@ Partial Public Class OzPB
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Brings the menu checks in line with values that were only stored: a host's designer values
+    ''' and the defaults Reset stores under _NoWork.
+    ''' </summary>
+    Private Sub _SetMenuChecks()
+        _MI_InnerFit.Checked = _InFit
+        _MI_OuterFit.Checked = _OutFit
+        _MI_Scale.Visible = (_InFit = False AndAlso _OutFit = False)
+        _MI_VirPos_Top.Checked = _AlignTop
+        _MI_VirPos_Mid.Checked = _AlignCenterHight
+        _MI_VirPos_Btm.Checked = _AlignBottom
+        _MI_HorPos_L.Checked = _AlignLeft
+        _MI_HorPos_Cnt.Checked = _AlignCenterWidth
+        _MI_HorPos_R.Checked = _AlignRight
+        _MI_Rot_L.Checked = _RotL
+        _MI_Rot_R.Checked = _RotR
+        _MI_Flip_H.Checked = _FlipH
+        _MI_Flip_V.Checked = _FlipV
+    End Sub
+
+    ''' <summary>
+    ''' Drops what belonged to the previous image (selection, scroll, comment) before a new path is
+    ''' taken. For "" nothing is left to paint. From Reset, which stored the defaults under _NoWork,
+    ''' it brings the menu in line with them and shows _File again.
+    ''' </summary>
+    Private Sub _ResetInner(ByVal _File As String)
+        Try
+            If _Sts._ValidRect = True Then
+                _StsReset()
+            Else
+                _Sts = New _StrcSts
+            End If
+            _XSrc = 0
+            _YSrc = 0
+            _Comment = ""
+            _L_Comment.Text = ""
+            _L_Comment.Visible = False
+            _TT.SetToolTip(Me, "")
+            If _NoWork = True Then _SetMenuChecks()
+            If _File = "" Then
+                If _OrgBMP IsNot Nothing Then _OrgBMP.Dispose()
+                _OrgBMP = Nothing
+                _WOrg = 0
+                _HOrg = 0
+                SyncLock _ModBMP
+                    _ModBMP.Dispose()
+                    _ModBMP = New Bitmap(1, 1)
+                End SyncLock
+            ElseIf _NoWork = True Then
+                _MakeOrgImg(_File)
+            End If
+        Catch ex As Exception
+            _LogOut(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Ends the gesture and leaves no valid selection. The change is reported, as an empty
+    ''' rectangle.
+    ''' </summary>
+    Private Sub _StsReset()
+        Try
+            _Sts = New _StrcSts
+            _CurRect = New Rectangle(0, 0, 0, 0)
+            _SelBMP = Nothing
+            If _InPaint = False Then Invalidate()
+            _SendSelRectEvnt()
+        Catch ex As Exception
+            _LogOut(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Lays the image out in the control. A fit derives the scale from the control size: outer fit
+    ''' shows the whole image, inner fit covers the control and cuts off the overflow. _ModBMP is
+    ''' _OrgBMP drawn at the scale; on each axis a smaller image is placed by the alignment and a
+    ''' larger one shows the part at the aligned edge. With _Move it only scrolls by the drag from the
+    ''' start point to _Point (both in the units of _Me_MouseUp). It runs on _BGW's thread as well,
+    ''' hence the lock OnPaint takes too.
+    ''' </summary>
+    Private Sub _MakeModImg(ByVal _Point As Point, ByVal _Move As Boolean)
+        Try
+            If _OrgBMP Is Nothing OrElse _WOrg = 0 OrElse _HOrg = 0 OrElse _WMe < 1 OrElse _HMe < 1 Then Exit Sub
+            SyncLock _ModBMP
+                If _Move = True Then
+                    _XSrc -= CInt((_Point.X - _Sts._StartPoint.X) * _CurScale)
+                    _YSrc -= CInt((_Point.Y - _Sts._StartPoint.Y) * _CurScale)
+                    _ClampScroll()
+                    Exit Sub
+                End If
+                If _OutFit = True OrElse _InFit = True Then
+                    If _OutFit = True Then
+                        _CurScale = CSng(Math.Min(_WMe / _WOrg, _HMe / _HOrg))
+                    Else
+                        _CurScale = CSng(Math.Max(_WMe / _WOrg, _HMe / _HOrg))
+                    End If
+                    ' Written back as _MakeModImg2 does, so assigning the same scale later does nothing.
+                    If _CurScale <> _PrvScale Then
+                        _PrvScale = _CurScale
+                        _SendScaleEvnt()
+                    End If
+                End If
+                _ModBMP.Dispose()
+                _ModBMP = New Bitmap(Math.Max(1, CInt(_WOrg * _CurScale)), Math.Max(1, CInt(_HOrg * _CurScale)))
+                Using _G As Graphics = Graphics.FromImage(_ModBMP)
+                    _G.DrawImage(_OrgBMP, 0, 0, _ModBMP.Width, _ModBMP.Height)
+                End Using
+                _Place(_ModBMP.Width, _WMe, _AlignRight, _AlignCenterWidth, _XSrc, _XDst, _WDst)
+                _Place(_ModBMP.Height, _HMe, _AlignBottom, _AlignCenterHight, _YSrc, _YDst, _HDst)
+                _SpcL = _XDst
+                _SpcR = _WMe - _XDst - _WDst
+                _SpcT = _YDst
+                _SpcB = _HMe - _YDst - _HDst
+            End SyncLock
+        Catch ex As Exception
+            _LogOut(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' One axis of the layout. The aligned share of the overflow (none set = start, as at the left
+    ''' or top) either scrolls the source of a larger image or moves a smaller one into the control.
+    ''' </summary>
+    Private Sub _Place(ByVal _Size As Integer, ByVal _MeSize As Integer, ByVal _AtEnd As Boolean, ByVal _AtCenter As Boolean, ByRef _Src As Integer, ByRef _Dst As Integer, ByRef _Len As Integer)
+        Dim _Off As Integer = 0
+        If _AtEnd = True Then
+            _Off = _Size - _MeSize
+        ElseIf _AtCenter = True Then
+            _Off = CInt((_Size - _MeSize) / 2)
+        End If
+        If _Size > _MeSize Then
+            _Src = _Off
+            _Dst = 0
+            _Len = _MeSize
+        Else
+            _Src = 0
+            _Dst = -_Off
+            _Len = _Size
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the scroll position within the image; a side that fits in the control does not scroll.
+    ''' </summary>
+    Private Sub _ClampScroll()
+        _XSrc = Math.Max(0, Math.Min(_XSrc, _ModBMP.Width - _WDst))
+        _YSrc = Math.Max(0, Math.Min(_YSrc, _ModBMP.Height - _HDst))
+    End Sub
+
+    ''' <summary>
+    ''' Arrow keys scroll a picture larger than the control by 20 pixels a press.
+    ''' </summary>
+    Private Sub _KeyMove(ByVal _DX As Integer, ByVal _DY As Integer)
+        Try
+            SyncLock _ModBMP
+                _XSrc += _DX * 20
+                _YSrc += _DY * 20
+                _ClampScroll()
+            End SyncLock
+            If _InPaint = False Then Invalidate()
+        Catch ex As Exception
+            _LogOut(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Starts the gesture of a left press. The point is kept in the units of _Me_MouseUp (client
+    ''' pixels divided by the scale). With OzAllowSelect a press on a grip resizes, inside or on the
+    ''' frame moves the frame, elsewhere starts a new selection (two clicks in point mode). In hand
+    ''' mode a press inside the selection drags it out. Otherwise the drag moves the picture.
+    ''' </summary>
+    Private Sub _Me_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim _Pt As Point
+        Dim _Grip As Integer = -1
+        Dim _Valid As Boolean
+        Dim _Hand As Boolean
+        Try
+            If e.Button <> MouseButtons.Left OrElse _OrgBMP Is Nothing Then Exit Sub
+            Me.Focus()
+            _Pt = New Point(CInt(e.X / _CurScale), CInt(e.Y / _CurScale))
+            _Valid = _Sts._ValidRect
+            _Hand = (_FrcOutDrag = True OrElse _CtrlCnt = 2)
+            If _Valid = True Then
+                _MakeModRect()
+                For I As Integer = 0 To 7
+                    If _GripNearRect(I).Contains(e.Location) Then
+                        _Grip = I
+                        Exit For
+                    End If
+                Next
+            End If
+            If _AllowSelect = True AndAlso _Hand = False AndAlso _Sts._Point1st = True Then
+                ' The second click of point mode keeps the first point as the start.
+                _Sts._Point1st = False
+                _Sts._Point2nd = True
+                Exit Sub
+            End If
+            If _Hand = True AndAlso _AllowOutDrag = True AndAlso _Valid = True AndAlso _ModRect.Contains(e.Location) Then
+                _DragStart()
+                Exit Sub
+            End If
+            _Sts = New _StrcSts
+            _Sts._StartPoint = _Pt
+            _Sts._ValidRect = _Valid
+            If _AllowSelect = False OrElse _Hand = True Then
+                _Sts._MovePicture = True
+            ElseIf _Grip > -1 Then
+                _Sts._SizeChange = True
+                _GripPos = _Grip
+                ' _Me_MouseUp sets _GripPos back to -1 before _BGW gets to the release, so the grip
+                ' of this gesture is kept here as well.
+                _StrPos = _Grip
+                _BaseRect = _CurRect
+            ElseIf _Valid = True AndAlso _LineNearRectOut.Contains(e.Location) Then
+                _Sts._MoveFrame = True
+                _BaseRect = _CurRect
+            ElseIf _SelMode = _EnumSelMode._PointMode Then
+                _Sts._Point1st = True
+                _Sts._ValidRect = False
+            Else
+                _Sts._Make = True
+                _Sts._ValidRect = False
+            End If
+        Catch ex As Exception
+            _LogOut(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' With the button down the new rectangle, the moved frame or the resized one is shown live.
+    ''' Without it the cursor tells what a press would do.
+    ''' </summary>
+    Private Sub _Me_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim _Cur As Cursor = Cursors.Arrow
+        Try
+            If _OrgBMP Is Nothing Then Exit Sub
+            If e.Button = MouseButtons.Left Then
+                If _Sts._Make = True OrElse _Sts._MoveFrame = True OrElse _Sts._SizeChange = True Then
+                    _MakeRect(New Point(CInt(e.X / _CurScale), CInt(e.Y / _CurScale)), _Sts)
+                    If _InPaint = False Then Invalidate()
+                End If
+                Exit Sub
+            End If
+            If _FrcOutDrag = True OrElse _CtrlCnt = 2 Then
+                _Cur = Cursors.Hand
+            ElseIf _AllowSelect = True AndAlso _Sts._ValidRect = True Then
+                _MakeModRect()
+                _Cur = Cursors.Cross
+                For I As Integer = 0 To 7
+                    If _GripNearRect(I).Contains(e.Location) Then
+                        ' Corners 0 and 4 lie on one diagonal, 2 and 6 on the other; odd grips are edges.
+                        _Cur = New Cursor() {Cursors.SizeNWSE, Cursors.SizeNS, Cursors.SizeNESW, Cursors.SizeWE}(I Mod 4)
+                        Exit For
+                    End If
+                Next
+                If _Cur Is Cursors.Cross AndAlso _LineNearRectOut.Contains(e.Location) Then _Cur = Cursors.SizeAll
+            End If
+            If Me.Cursor IsNot _Cur Then Me.Cursor = _Cur
+        Catch ex As Exception
+            _LogOut(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Makes _CurRect, in image pixels, for the gesture in _WSts: from the start point to _Point in
+    ''' any direction, or _BaseRect moved, or _BaseRect resized at the grip of the gesture. The points
+    ''' are in the units of _Me_MouseUp, so the scroll and the placement are taken out with the scale.
+    ''' The result stays inside the image and within the size and aspect limits. When _WSts ends the
+    ''' gesture the selection becomes valid, its image is cut out and the change is reported.
+    ''' </summary>
+    Private Sub _MakeRect(ByVal _Point As Point, ByVal _WSts As _StrcSts)
+        Dim _OffX, _OffY, _DX, _DY As Integer
+        Dim _L, _T, _R, _B As Integer
+        Dim _Rect As Rectangle
+        Try
+            If _OrgBMP Is Nothing Then Exit Sub
+            _OffX = CInt((_XSrc - _XDst) / _CurScale)
+            _OffY = CInt((_YSrc - _YDst) / _CurScale)
+            _DX = _Point.X - _WSts._StartPoint.X
+            _DY = _Point.Y - _WSts._StartPoint.Y
+            If _WSts._MoveFrame = True Then
+                _Rect = _BaseRect
+                _Rect.Offset(_DX, _DY)
+            ElseIf _WSts._SizeChange = True Then
+                ' Grips run clockwise from the top left corner: 0 1 2 along the top, 3 on the right,
+                ' 4 5 6 along the bottom, 7 on the left.
+                _L = _BaseRect.Left
+                _T = _BaseRect.Top
+                _R = _BaseRect.Right
+                _B = _BaseRect.Bottom
+                If _StrPos = 0 OrElse _StrPos = 6 OrElse _StrPos = 7 Then _L += _DX
+                If _StrPos >= 2 AndAlso _StrPos <= 4 Then _R += _DX
+                If _StrPos <= 2 Then _T += _DY
+                If _StrPos >= 4 AndAlso _StrPos <= 6 Then _B += _DY
+                _Rect = Rectangle.FromLTRB(Math.Min(_L, _R), Math.Min(_T, _B), Math.Max(_L, _R), Math.Max(_T, _B))
+            ElseIf _WSts._Point1st = True Then
+                ' Only the first point of point mode: grip 0 marks it.
+                _Rect = New Rectangle(_WSts._StartPoint.X + _OffX, _WSts._StartPoint.Y + _OffY, 0, 0)
+            Else
+                _L = _WSts._StartPoint.X + _OffX
+                _T = _WSts._StartPoint.Y + _OffY
+                _R = _Point.X + _OffX
+                _B = _Point.Y + _OffY
+                _Rect = Rectangle.FromLTRB(Math.Min(_L, _R), Math.Min(_T, _B), Math.Max(_L, _R), Math.Max(_T, _B))
+            End If
+            If _WSts._MoveFrame = False AndAlso _WSts._Point1st = False Then _Rect.Intersect(New Rectangle(0, 0, _WOrg, _HOrg))
+            If _WSts._Point1st = False Then _Rect.Size = _LimitSize(_Rect.Size)
+            ' A moved or enlarged frame is pushed back inside the image rather than cut.
+            _Rect.X = Math.Max(0, Math.Min(_Rect.X, _WOrg - _Rect.Width))
+            _Rect.Y = Math.Max(0, Math.Min(_Rect.Y, _HOrg - _Rect.Height))
+            _CurRect = _Rect
+            _Sts._ValidRect = True
+            If _WSts._EndMake = True AndAlso _CurRect.Width > 0 AndAlso _CurRect.Height > 0 Then
+                _SelBMP = _OrgBMP.Clone(_CurRect, _OrgBMP.PixelFormat)
+                If Me.InvokeRequired Then
+                    Me.Invoke(New _Dlg(AddressOf _SendSelRectEvnt))
+                Else
+                    _SendSelRectEvnt()
+                End If
+            End If
+        Catch ex As Exception
+            _LogOut(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Width and height within OzMinimum* and OzMaximum* (0 = no limit). With OzAspectRatio the
+    ''' height follows the width, within the limits _MakeAsp computes for the current image.
+    ''' </summary>
+    Private Function _LimitSize(ByVal _Size As Size) As Size
+        Dim _W As Integer = _Size.Width
+        Dim _H As Integer = _Size.Height
+        If _Asp <> 0 Then
+            _MakeAsp()
+            _W = _Limit(_W, _MinWAsp, _MaxWAsp)
+            _H = _Limit(CInt(_W * _Asp), _MinHAsp, _MaxHAsp)
+        Else
+            _W = _Limit(_W, _MinW, _MaxW)
+            _H = _Limit(_H, _MinH, _MaxH)
+        End If
+        Return New Size(_W, _H)
+    End Function
+
+    Private Function _Limit(ByVal _Value As Integer, ByVal _Min As Integer, ByVal _Max As Integer) As Integer
+        If _Max > 0 AndAlso _Value > _Max Then _Value = _Max
+        If _Min > 0 AndAlso _Value < _Min Then _Value = _Min
+        Return _Value
+    End Function
+
+    ''' <summary>
+    ''' _ModRect is _CurRect in control pixels. The eight grips sit on its corners and edge
+    ''' midpoints; _GripNearRect and _LineNearRectOut are the areas a press hits them in.
+    ''' </summary>
+    Private Sub _MakeModRect()
+        Dim _Xs(), _Ys() As Integer
+        Try
+            _ModRect = New Rectangle(CInt(_CurRect.X * _CurScale) - _XSrc + _XDst, CInt(_CurRect.Y * _CurScale) - _YSrc + _YDst, CInt(_CurRect.Width * _CurScale), CInt(_CurRect.Height * _CurScale))
+            _Xs = New Integer() {_ModRect.Left, _ModRect.Left + _ModRect.Width \ 2, _ModRect.Right, _ModRect.Right, _ModRect.Right, _ModRect.Left + _ModRect.Width \ 2, _ModRect.Left, _ModRect.Left}
+            _Ys = New Integer() {_ModRect.Top, _ModRect.Top, _ModRect.Top, _ModRect.Top + _ModRect.Height \ 2, _ModRect.Bottom, _ModRect.Bottom, _ModRect.Bottom, _ModRect.Top + _ModRect.Height \ 2}
+            For I As Integer = 0 To 7
+                _GripRect(I) = New Rectangle(_Xs(I) - _GripSize \ 2, _Ys(I) - _GripSize \ 2, _GripSize, _GripSize)
+                _GripNearRect(I) = New Rectangle(_Xs(I) - _NearSize \ 2, _Ys(I) - _NearSize \ 2, _NearSize, _NearSize)
+            Next
+            _LineNearRectOut = _ModRect
+            _LineNearRectOut.Inflate(_NearSize \ 2, _NearSize \ 2)
+        Catch ex As Exception
+            _LogOut(ex)
+        End Try
+    End Sub
+
 #End Region
 
+End Class
+
+Public Class OzImageFileChangedEventArgs
+    Inherits EventArgs
+    Public Property ImageFile As String
+End Class
+
+Public Class OzDisplayedRectangleChangedEventArgs
+    Inherits EventArgs
+    Public Property DisplayedRectangle As Rectangle
+End Class
+
+Public Class OzSelectedRectangleChangedEventArgs
+    Inherits EventArgs
+    Public Property SelectedRectangle As Rectangle
+End Class
+
+Public Class OzScaleChangedEventArgs
+    Inherits EventArgs
+    Public Property DisplayedScale As Single
+End Class
+
+Public Class OzRotationChangedEventArgs
+    Inherits EventArgs
+    Public Property FlipHolizontal As Boolean
+    Public Property FlipVertical As Boolean
+    Public Property RotationLeft As Boolean
+    Public Property RotationRight As Boolean
+End Class
+
+Public Class OzAlignChangedEventArgs
+    Inherits EventArgs
+    Public Property AlignBottom As Boolean
+    Public Property AlignHightCenter As Boolean
+    Public Property AlignLeft As Boolean
+    Public Property AlignRight As Boolean
+    Public Property AlignTop As Boolean
+    Public Property AlignWidthCenter As Boolean
+    Public Property InnerFit As Boolean
+    Public Property OuterFit As Boolean
+End Class
+
+''' <summary>
+''' Drag data of a selection dragged out of an OzPB. It carries the image as PNG bytes, so it can be
+''' serialized wherever the drop lands.
+''' </summary>
+<Serializable()>
+Public Class BitmapTransfer
+    Private _Png() As Byte
+
+    Public Sub New(ByVal _Bmp As Bitmap)
+        Using _MS As New MemoryStream
+            _Bmp.Save(_MS, System.Drawing.Imaging.ImageFormat.Png)
+            _Png = _MS.ToArray
+        End Using
+    End Sub
+
+    Public Function ToBitmap() As Bitmap
+        Return New Bitmap(New MemoryStream(_Png))
+    End Function
 End Class
