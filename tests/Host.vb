@@ -12,8 +12,9 @@ Friend Module Host
     ''' An OzPB of the given client size on a shown form.
     ''' </summary>
     Friend Function NewPB(ByVal w As Integer, ByVal h As Integer) As OzPB
-        Dim f As New Form With {.ClientSize = New Size(w, h), .StartPosition = FormStartPosition.Manual}
-        Dim pb As New OzPB With {.Dock = DockStyle.Fill}
+        If Environment.GetEnvironmentVariable("OZDBG") IsNot Nothing AndAlso System.Diagnostics.Trace.Listeners.Count < 2 Then System.Diagnostics.Trace.Listeners.Add(New System.Diagnostics.TextWriterTraceListener("/tmp/dbg.txt")) : System.Diagnostics.Trace.AutoFlush = True
+        Dim f As New Form With {.ClientSize = New Size(w + 150, h + 50), .StartPosition = FormStartPosition.Manual}
+        Dim pb As New OzPB With {.Size = New Size(w, h)}
         f.Controls.Add(pb)
         f.Show()
         Application.DoEvents()
@@ -53,5 +54,80 @@ Friend Module Host
 
     Friend Function Near(ByVal a As Color, ByVal b As Color) As Boolean
         Return Math.Abs(CInt(a.R) - b.R) < 40 AndAlso Math.Abs(CInt(a.G) - b.G) < 40 AndAlso Math.Abs(CInt(a.B) - b.B) < 40
+    End Function
+End Module
+
+''' <summary>
+''' What a user does with mouse, keys and drops, sent through the controls' own On... methods.
+''' </summary>
+Friend Module Input
+    Friend Sub Raise(ByVal c As Object, ByVal name As String, ByVal e As EventArgs)
+        c.GetType().GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, New Object() {e})
+        Application.DoEvents()
+    End Sub
+
+    Friend Sub Drag(ByVal c As Control, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
+        Raise(c, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x1, y1, 0))
+        Raise(c, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, x2, y2, 0))
+        Raise(c, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, x2, y2, 0))
+    End Sub
+
+    Friend Sub Key(ByVal c As Control, ByVal k As Keys)
+        Raise(c, "OnPreviewKeyDown", New PreviewKeyDownEventArgs(k))
+    End Sub
+
+    ''' <summary>
+    ''' Pumps messages until the condition holds (the worker reports mouse-ups through Invoke).
+    ''' </summary>
+    Friend Function WaitFor(ByVal cond As Func(Of Boolean)) As Boolean
+        Dim t As Date = Now.AddSeconds(5)
+        Do Until cond() OrElse Now > t
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return cond()
+    End Function
+
+    Friend Function Menu(ByVal c As Control, ByVal text As String) As ToolStripMenuItem
+        Return FindItem(c.ContextMenuStrip.Items, text)
+    End Function
+
+    Private Function FindItem(ByVal items As ToolStripItemCollection, ByVal text As String) As ToolStripMenuItem
+        For Each i As ToolStripItem In items
+            Dim m As ToolStripMenuItem = TryCast(i, ToolStripMenuItem)
+            If m Is Nothing Then Continue For
+            If m.Text = text Then Return m
+            Dim found As ToolStripMenuItem = FindItem(m.DropDownItems, text)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+End Module
+
+Friend Module Files
+    ''' <summary>
+    ''' A Shell Link file whose LinkInfo names target as its local base path.
+    ''' </summary>
+    Friend Sub WriteLink(ByVal lnk As String, ByVal target As String)
+        Dim ms As New MemoryStream
+        Dim w As New BinaryWriter(ms)
+        w.Write(&H4C) : w.Write(New Guid("00021401-0000-0000-C000-000000000046").ToByteArray()) : w.Write(2)
+        w.Write(New Byte(&H4C - 25) {})
+        Dim path() As Byte = Text.Encoding.Default.GetBytes(target & Chr(0))
+        w.Write(&H1C + 17 + path.Length + 1) : w.Write(&H1C) : w.Write(1) : w.Write(&H1C) : w.Write(&H1C + 17) : w.Write(0) : w.Write(&H1C + 17 + path.Length)
+        w.Write(17) : w.Write(3) : w.Write(0) : w.Write(&H10) : w.Write(CByte(0))
+        w.Write(path) : w.Write(CByte(0))
+        File.WriteAllBytes(lnk, ms.ToArray())
+    End Sub
+
+    Friend Function MakeZip(ByVal name As String, ParamArray files() As String) As String
+        Dim p As String = Path.Combine(Host.Dir, name)
+        Using z As New Ionic.Zip.ZipFile
+            For Each f As String In files
+                z.AddFile(f, "")
+            Next
+            z.Save(p)
+        End Using
+        Return p
     End Function
 End Module

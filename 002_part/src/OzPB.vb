@@ -1821,7 +1821,9 @@ Partial Public Class OzPB
             ' DrawImage(img, 0, 0) sizes the image by resolution. Giving the target the source DPI
             ' draws it pixel for pixel; otherwise a 72-dpi image would be enlarged by 96/72. The
             ' bitmap is set back to 96 dpi afterwards.
-            _OrgBMP.SetResolution(_Img.HorizontalResolution, _Img.VerticalResolution)
+            ' libgdiplus reports 0 dpi where GDI+ has 96 (FromHbitmap, a JPEG without density), and
+            ' SetResolution refuses 0: such an image is drawn at the target's own 96 dpi.
+            If _Img.HorizontalResolution > 0 AndAlso _Img.VerticalResolution > 0 Then _OrgBMP.SetResolution(_Img.HorizontalResolution, _Img.VerticalResolution)
             Using _G As Graphics = Graphics.FromImage(_OrgBMP)
                 _G.DrawImage(_Img, 0, 0)
             End Using

@@ -79,7 +79,10 @@ static void *gdiplus(const char *name)
 int BitBlt(void *dst, int x, int y, int w, int h, void *src, int xs, int ys, int rop)
 {
     int (*blt)(void *, int, int, int, int, void *, int, int, int) = gdiplus("BitBlt");
-    return blt ? blt(dst, x, y, w, h, src, xs, ys, rop) : 0;
+    if (!blt) return 0;
+    /* A blit that covers the whole of a window's surface showed nothing on the screen here, so
+       the first row goes separately. */
+    return blt(dst, x, y, w, 1, src, xs, ys, rop) && (h == 1 || blt(dst, x, y + 1, w, h - 1, src, xs, ys + 1, rop));
 }
 
 int DeleteObject(void *obj)
