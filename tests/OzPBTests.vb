@@ -213,12 +213,24 @@ Public Class OzPBTests
         Dim pb As OzPB = NewPB(100, 100)
         pb.OzEnableComment = True
         pb.OzEnableTooltip = True
-        Dim file As String = MakeImage("commented.png", 100, 100, Color.Red)
+        Dim file As String = MakeImage("commented.jpg", 100, 100, Color.Red, ImageFormat.Jpeg)
+        ' An EXIF XPComment (tag 40092, bytes of UTF-16 text) right after the JPEG's SOI marker.
+        Dim xp() As Byte = System.Text.Encoding.Unicode.GetBytes("xp" & Chr(0))
+        Dim exif As New MemoryStream
+        Dim w As New BinaryWriter(exif)
+        w.Write(System.Text.Encoding.ASCII.GetBytes("Exif" & Chr(0) & Chr(0) & "II*" & Chr(0)))
+        w.Write(8) : w.Write(CShort(1)) : w.Write(CUShort(&H9C9C)) : w.Write(CShort(1)) : w.Write(xp.Length) : w.Write(26) : w.Write(0) : w.Write(xp)
+        Dim jpg() As Byte = IO.File.ReadAllBytes(file)
+        Dim all As New List(Of Byte)(jpg.Take(2))
+        all.AddRange({&HFF, &HE1, CByte((exif.Length + 2) >> 8), CByte((exif.Length + 2) And &HFF)})
+        all.AddRange(exif.ToArray)
+        all.AddRange(jpg.Skip(2))
+        IO.File.WriteAllBytes(file, all.ToArray)
         IO.File.WriteAllText(file & ":Comment", "hello")
         pb.OzImageFile = file
         Dim label As Label = pb.Controls.OfType(Of Label).First
-        Assert.Equal(" hello", pb.OzCommentText)
-        Assert.Equal(" hello", label.Text)
+        Assert.Equal("xp hello", pb.OzCommentText)
+        Assert.Equal("xp hello", label.Text)
         Assert.True(label.Visible)
         pb.OzCommentColor = Color.Green
         pb.OzCommentText = "typed"

@@ -76,13 +76,30 @@ static void *gdiplus(const char *name)
     return lib ? dlsym(lib, name) : NULL;
 }
 
+/* The destination's cairo context (the field after GpGraphics' backend) around the hand-on:
+   libgdiplus's BitBlt leaves it on the SOURCE operator, so its state is saved and restored, and
+   its surface is flushed, without which the copy and all that was drawn on that window after it
+   (a transparent label's text over the picture) did not show here. */
+static void *cairo_call(const char *name)
+{
+    void *cairo = dlopen("libcairo.so.2", RTLD_NOW);
+    return cairo ? dlsym(cairo, name) : NULL;
+}
+
 int BitBlt(void *dst, int x, int y, int w, int h, void *src, int xs, int ys, int rop)
 {
     int (*blt)(void *, int, int, int, int, void *, int, int, int) = gdiplus("BitBlt");
-    if (!blt) return 0;
-    /* A blit that covers the whole of a window's surface showed nothing on the screen here, so
-       the first row goes separately. */
-    return blt(dst, x, y, w, 1, src, xs, ys, rop) && (h == 1 || blt(dst, x, y + 1, w, h - 1, src, xs, ys + 1, rop));
+    void (*save)(void *) = cairo_call("cairo_save"), (*restore)(void *) = cairo_call("cairo_restore");
+    void *(*target)(void *) = cairo_call("cairo_get_target");
+    void (*flush)(void *) = cairo_call("cairo_surface_flush");
+    void *ct = *(void **)((char *)dst + sizeof(void *));
+    int done;
+    if (!blt || !save || !restore || !target || !flush) return 0;
+    save(ct);
+    done = blt(dst, x, y, w, h, src, xs, ys, rop);
+    restore(ct);
+    flush(target(ct));
+    return done;
 }
 
 int DeleteObject(void *obj)
