@@ -12,7 +12,6 @@ Friend Module Host
     ''' An OzPB of the given client size on a shown form.
     ''' </summary>
     Friend Function NewPB(ByVal w As Integer, ByVal h As Integer) As OzPB
-        If Environment.GetEnvironmentVariable("OZDBG") IsNot Nothing AndAlso System.Diagnostics.Trace.Listeners.Count < 2 Then System.Diagnostics.Trace.Listeners.Add(New System.Diagnostics.TextWriterTraceListener("/tmp/dbg.txt")) : System.Diagnostics.Trace.AutoFlush = True
         Dim f As New Form With {.ClientSize = New Size(w + 150, h + 50), .StartPosition = FormStartPosition.Manual}
         Dim pb As New OzPB With {.Size = New Size(w, h)}
         f.Controls.Add(pb)

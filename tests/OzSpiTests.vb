@@ -2,7 +2,7 @@ Public Class OzSpiTests
     ''' <summary>
     ''' A 100 x 100 red PPM with a blue 10 x 10 top left corner; P6 is binary, P3 the text form.
     ''' </summary>
-    Private Function MakePpm(ByVal name As String, ByVal kind As String) As String
+    Friend Function MakePpm(ByVal name As String, ByVal kind As String) As String
         Dim p As String = Path.Combine(Dir, name)
         Dim data As New List(Of Byte)(System.Text.Encoding.ASCII.GetBytes(kind & vbLf & "100 100" & vbLf & "255" & vbLf))
         For y As Integer = 0 To 99
