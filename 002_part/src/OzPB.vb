@@ -2783,8 +2783,8 @@ Partial Public Class OzPB
     End Sub
 
     ''' <summary>
-    ''' Drops what belonged to the previous image (selection, scroll, comment) before a new path is
-    ''' taken. For "" nothing is left to paint. From Reset, which stored the defaults under _NoWork,
+    ''' Drops what belonged to the previous image (selection, comment; its layout drops the scroll)
+    ''' before a new path is taken. For "" nothing is left to paint. From Reset, which stored the defaults under _NoWork,
     ''' it brings the menu in line with them and shows _File again.
     ''' </summary>
     Private Sub _ResetInner(ByVal _File As String)
@@ -2794,8 +2794,6 @@ Partial Public Class OzPB
             Else
                 _Sts = New _StrcSts
             End If
-            _XSrc = 0
-            _YSrc = 0
             _Comment = ""
             _L_Comment.Text = ""
             _L_Comment.Visible = False
@@ -2970,9 +2968,7 @@ Partial Public Class OzPB
                 _Sts._MovePicture = True
             ElseIf _Grip > -1 Then
                 _Sts._SizeChange = True
-                _GripPos = _Grip
-                ' _Me_MouseUp sets _GripPos back to -1 before _BGW gets to the release, so the grip
-                ' of this gesture is kept here as well.
+                ' Not in _GripPos: _Me_MouseUp sets that back to -1 before _BGW gets to the release.
                 _StrPos = _Grip
                 _BaseRect = _CurRect
             ElseIf _Valid = True AndAlso _LineNearRectOut.Contains(e.Location) Then
