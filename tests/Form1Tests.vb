@@ -147,6 +147,19 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub AnotherFolderAfterAPickEndsInItsCount()
+        Dim d As String = Folder("picked")
+        Dim other As String = Folder("other")
+        TV.OzSelectedDirectory = d
+        Click(1)
+        status.Clear()
+        TV.OzSelectedDirectory = other
+        Application.DoEvents()
+        ' The cleared selection is reported once, before the new folder.
+        Assert.Equal({" 選択されていません", " ディレクトリ変更 " & other, " ListView作成完了 (4)"}, status.ToArray)
+    End Sub
+
+    <Fact>
     Public Sub HiddenButtonsSelectAndDeselectTheThirdItem()
         TV.OzSelectedDirectory = Folder("buttons")
         Raise(Find(Of Button)("_B1"), "OnClick", EventArgs.Empty)

@@ -159,6 +159,8 @@ Namespace OzTNLV
             Dim _Exts As New List(Of String)(_GdiExtList)
             _Exts.AddRange(_SPI.OzExtensions)
             SelectedIndices.Clear()
+            ' The cleared selection belongs to the previous folder: reported now, not after the new list.
+            If _EvntPending = True Then _SendEvnt()
             VirtualListSize = 0
             _Checked.Clear()
             _CurIdx = -1
@@ -292,7 +294,8 @@ Namespace OzTNLV
                     _SendEvnt()
                 ElseIf _EvntPending = False Then
                     _EvntPending = True
-                    BeginInvoke(New MethodInvoker(AddressOf _SendEvnt))
+                    ' Skipped when _MakeList has already sent it.
+                    BeginInvoke(New MethodInvoker(Sub() If _EvntPending = True Then _SendEvnt()))
                 End If
             Catch ex As Exception
                 _LogOut(ex)
