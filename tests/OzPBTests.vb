@@ -197,6 +197,26 @@ Public Class OzPBTests
     End Sub
 
     <Fact>
+    Public Sub AlphaAndCommentKeepThePartOnScreen()
+        Dim pb As OzPB = NewPB(100, 100)
+        pb.OzImageFile = MakeImage("kept.png", 300, 300, Color.Red)
+        pb.OzDisplayRectangle = New Rectangle(0, 0, 20, 20)
+        pb.OzAlpha = 0.99F
+        Assert.Equal(5.0F, pb.OzCurrentScale)
+        Assert.True(Near(Painted(pb).GetPixel(2, 2), Color.Blue))
+        ' Centred at scale 1, then scrolled to the blue corner by the keys.
+        pb.OzCurrentScale = 1
+        pb.OzAllowKeyMove = True
+        For i As Integer = 1 To 5
+            Key(pb, Keys.Left)
+            Key(pb, Keys.Up)
+        Next
+        pb.OzEnableComment = True
+        Assert.True(Near(Painted(pb).GetPixel(2, 2), Color.Blue))
+        Close(pb)
+    End Sub
+
+    <Fact>
     Public Sub AlphaPaintsTranslucent()
         Dim pb As OzPB = NewPB(100, 100)
         pb.BackColor = Color.White

@@ -181,6 +181,10 @@ Partial Public Class OzPB
     Private _StrPos As Integer
     Private _CurScale As Single
     Private _PrvScale As Single
+    ''' <summary>
+    ''' _LayoutKey of the last placement, by _MakeModImg or _MakeModImg2.
+    ''' </summary>
+    Private _Layout As Object
     Private _ModScale As Single
     Private _Alpha As Single
     Private _Asp As Single
@@ -1910,6 +1914,7 @@ Partial Public Class OzPB
             Using _G As Graphics = Graphics.FromImage(_ModBMP)
                 _G.DrawImage(_OrgBMP, 0, 0, _ModBMP.Width, _ModBMP.Height)
             End Using
+            _Layout = _LayoutKey()
             ' With _NoWork set, both setters only store. Writing back the computed scale and the
             ' clamped rectangle triggers no rebuild and no events.
             _NoWork = True
@@ -2867,8 +2872,13 @@ Partial Public Class OzPB
                 Using _G As Graphics = Graphics.FromImage(_ModBMP)
                     _G.DrawImage(_OrgBMP, 0, 0, _ModBMP.Width, _ModBMP.Height)
                 End Using
-                _Place(_ModBMP.Width, _WMe, _AlignRight, _AlignCenterWidth, _XSrc, _XDst, _WDst)
-                _Place(_ModBMP.Height, _HMe, _AlignBottom, _AlignCenterHight, _YSrc, _YDst, _HDst)
+                ' Placed anew only when what the layout is made from changed: a rebuild for OzAlpha
+                ' or OzEnableComment keeps the part on screen, scrolled or from OzDisplayRectangle.
+                If _LayoutKey().Equals(_Layout) = False Then
+                    _Layout = _LayoutKey()
+                    _Place(_ModBMP.Width, _WMe, _AlignRight, _AlignCenterWidth, _XSrc, _XDst, _WDst)
+                    _Place(_ModBMP.Height, _HMe, _AlignBottom, _AlignCenterHight, _YSrc, _YDst, _HDst)
+                End If
                 _SpcL = _XDst
                 _SpcR = _WMe - _XDst - _WDst
                 _SpcT = _YDst
@@ -2878,6 +2888,14 @@ Partial Public Class OzPB
             _LogOut(ex)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' What the layout on screen is made from: the image, its size at the scale, the control size
+    ''' and the alignment.
+    ''' </summary>
+    Private Function _LayoutKey() As Object
+        Return Tuple.Create(_OrgBMP, _ModBMP.Size, New Size(_WMe, _HMe), _AlignRight, _AlignCenterWidth, _AlignBottom, _AlignCenterHight)
+    End Function
 
     ''' <summary>
     ''' One axis of the layout. The aligned share of the overflow (none set = start, as at the left
