@@ -85,6 +85,23 @@ Public Class SelectionTests
     End Sub
 
     <Fact>
+    Public Sub LimitedRectangleKeepsItsFixedCorner()
+        Dim rects As New List(Of Rectangle)
+        Dim pb As OzPB = Selecting(rects)
+        pb.OzMaximumWidth = 50
+        pb.OzMaximumHeight = 40
+        ' Dragged up and to the left: the frame grows from the press point.
+        Assert.Equal(New Rectangle(100, 40, 50, 40), Select1(pb, rects, 150, 80, 20, 10))
+        ' Grip 0 pulled outward at the maximum: the bottom right corner stays, so the frame does.
+        Assert.Equal(New Rectangle(100, 40, 50, 40), Select1(pb, rects, 100, 40, 80, 20))
+        pb.OzMaximumWidth = 0
+        pb.OzMaximumHeight = 0
+        pb.OzAspectRatio = 0.5F
+        Assert.Equal(New Rectangle(20, 10, 170, 85), Select1(pb, rects, 190, 95, 20, 40))
+        Close(pb)
+    End Sub
+
+    <Fact>
     Public Sub ZoomAndScrollAreTakenOutOfTheRectangle()
         Dim rects As New List(Of Rectangle)
         Dim pb As OzPB = Selecting(rects)
@@ -151,6 +168,11 @@ Public Class SelectionTests
         Select1(pb, rects, 10, 10, 50, 50)
         Raise(pb.ContextMenuStrip, "OnOpening", New ComponentModel.CancelEventArgs)
         Assert.True(Menu(pb, "クリップボードにコピー").Enabled)
+        ' A drag along one row leaves no area: the selection is discarded.
+        Assert.Equal(New Rectangle(0, 0, 0, 0), Select1(pb, rects, 60, 70, 160, 70))
+        Assert.Null(pb.OzSelectedImage)
+        Raise(pb.ContextMenuStrip, "OnOpening", New ComponentModel.CancelEventArgs)
+        Assert.False(Menu(pb, "クリップボードにコピー").Enabled)
         Close(pb)
     End Sub
 End Class

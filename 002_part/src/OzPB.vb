@@ -3043,13 +3043,16 @@ Partial Public Class OzPB
     ''' Makes _CurRect, in image pixels, for the gesture in _WSts: from the start point to _Point in
     ''' any direction, or _BaseRect moved, or _BaseRect resized at the grip of the gesture. The points
     ''' are in the units of _Me_MouseUp, so the scroll and the placement are taken out with the scale.
-    ''' The result stays inside the image and within the size and aspect limits. When _WSts ends the
-    ''' gesture the selection becomes valid, its image is cut out and the change is reported.
+    ''' The result stays inside the image and within the size and aspect limits, which keep the
+    ''' corner the user holds fixed: the start point, or the edges opposite the grip. When _WSts ends
+    ''' the gesture a rectangle with area becomes the selection, its image is cut out and the change
+    ''' is reported; one without area is discarded, as a release at the start point is.
     ''' </summary>
     Private Sub _MakeRect(ByVal _Point As Point, ByVal _WSts As _StrcSts)
         Dim _OffX, _OffY, _DX, _DY As Integer
         Dim _L, _T, _R, _B As Integer
         Dim _Rect As Rectangle
+        Dim _Size As Size
         Try
             If _OrgBMP Is Nothing Then Exit Sub
             _OffX = CInt((_XSrc - _XDst) / _CurScale)
@@ -3059,41 +3062,59 @@ Partial Public Class OzPB
             If _WSts._MoveFrame = True Then
                 _Rect = _BaseRect
                 _Rect.Offset(_DX, _DY)
-            ElseIf _WSts._SizeChange = True Then
-                ' Grips run clockwise from the top left corner: 0 1 2 along the top, 3 on the right,
-                ' 4 5 6 along the bottom, 7 on the left.
-                _L = _BaseRect.Left
-                _T = _BaseRect.Top
-                _R = _BaseRect.Right
-                _B = _BaseRect.Bottom
-                If _StrPos = 0 OrElse _StrPos = 6 OrElse _StrPos = 7 Then _L += _DX
-                If _StrPos >= 2 AndAlso _StrPos <= 4 Then _R += _DX
-                If _StrPos <= 2 Then _T += _DY
-                If _StrPos >= 4 AndAlso _StrPos <= 6 Then _B += _DY
-                _Rect = Rectangle.FromLTRB(Math.Min(_L, _R), Math.Min(_T, _B), Math.Max(_L, _R), Math.Max(_T, _B))
+                _Rect.Size = _LimitSize(_Rect.Size)
             ElseIf _WSts._Point1st = True Then
                 ' Only the first point of point mode: grip 0 marks it.
                 _Rect = New Rectangle(_WSts._StartPoint.X + _OffX, _WSts._StartPoint.Y + _OffY, 0, 0)
             Else
-                _L = _WSts._StartPoint.X + _OffX
-                _T = _WSts._StartPoint.Y + _OffY
-                _R = _Point.X + _OffX
-                _B = _Point.Y + _OffY
-                _Rect = Rectangle.FromLTRB(Math.Min(_L, _R), Math.Min(_T, _B), Math.Max(_L, _R), Math.Max(_T, _B))
+                ' (_L, _T) is the corner that stays, (_R, _B) the one that follows the mouse.
+                If _WSts._SizeChange = True Then
+                    ' Grips run clockwise from the top left corner: 0 1 2 along the top, 3 on the right,
+                    ' 4 5 6 along the bottom, 7 on the left.
+                    _L = _BaseRect.Left
+                    _T = _BaseRect.Top
+                    _R = _BaseRect.Right
+                    _B = _BaseRect.Bottom
+                    If _StrPos = 0 OrElse _StrPos = 6 OrElse _StrPos = 7 Then
+                        _L = _BaseRect.Right
+                        _R = _BaseRect.Left + _DX
+                    ElseIf _StrPos >= 2 AndAlso _StrPos <= 4 Then
+                        _R += _DX
+                    End If
+                    If _StrPos <= 2 Then
+                        _T = _BaseRect.Bottom
+                        _B = _BaseRect.Top + _DY
+                    ElseIf _StrPos >= 4 AndAlso _StrPos <= 6 Then
+                        _B += _DY
+                    End If
+                Else
+                    _L = _WSts._StartPoint.X + _OffX
+                    _T = _WSts._StartPoint.Y + _OffY
+                    _R = _Point.X + _OffX
+                    _B = _Point.Y + _OffY
+                End If
+                _L = Math.Max(0, Math.Min(_L, _WOrg))
+                _T = Math.Max(0, Math.Min(_T, _HOrg))
+                _R = Math.Max(0, Math.Min(_R, _WOrg))
+                _B = Math.Max(0, Math.Min(_B, _HOrg))
+                _Size = _LimitSize(New Size(Math.Abs(_R - _L), Math.Abs(_B - _T)))
+                _Rect = New Rectangle(If(_R < _L, _L - _Size.Width, _L), If(_B < _T, _T - _Size.Height, _T), _Size.Width, _Size.Height)
             End If
-            If _WSts._MoveFrame = False AndAlso _WSts._Point1st = False Then _Rect.Intersect(New Rectangle(0, 0, _WOrg, _HOrg))
-            If _WSts._Point1st = False Then _Rect.Size = _LimitSize(_Rect.Size)
             ' A moved or enlarged frame is pushed back inside the image rather than cut.
             _Rect.X = Math.Max(0, Math.Min(_Rect.X, _WOrg - _Rect.Width))
             _Rect.Y = Math.Max(0, Math.Min(_Rect.Y, _HOrg - _Rect.Height))
             _CurRect = _Rect
             _Sts._ValidRect = True
-            If _WSts._EndMake = True AndAlso _CurRect.Width > 0 AndAlso _CurRect.Height > 0 Then
-                _SelBMP = _OrgBMP.Clone(_CurRect, _OrgBMP.PixelFormat)
+            If _WSts._EndMake = True Then
+                Dim _Send As _Dlg = AddressOf _StsReset
+                If _CurRect.Width > 0 AndAlso _CurRect.Height > 0 Then
+                    _SelBMP = _OrgBMP.Clone(_CurRect, _OrgBMP.PixelFormat)
+                    _Send = AddressOf _SendSelRectEvnt
+                End If
                 If Me.InvokeRequired Then
-                    Me.Invoke(New _Dlg(AddressOf _SendSelRectEvnt))
+                    Me.Invoke(_Send)
                 Else
-                    _SendSelRectEvnt()
+                    _Send()
                 End If
             End If
         Catch ex As Exception
