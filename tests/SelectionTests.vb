@@ -66,7 +66,7 @@ Public Class SelectionTests
     End Sub
 
     <Fact>
-    Public Sub SizeAndAspectLimitsBoundTheSelection()
+    Public Sub SizeAndAspectLimitsBoundTheSelectionFromItsFixedCorner()
         Dim rects As New List(Of Rectangle)
         Dim pb As OzPB = Selecting(rects)
         pb.OzMinimumWidth = 30
@@ -74,22 +74,6 @@ Public Class SelectionTests
         pb.OzMaximumWidth = 50
         pb.OzMaximumHeight = 40
         Assert.Equal(New Size(30, 30), Select1(pb, rects, 10, 10, 20, 20).Size)
-        Assert.Equal(New Size(50, 40), Select1(pb, rects, 10, 10, 110, 90).Size)
-        pb.OzMaximumWidth = 0
-        pb.OzMaximumHeight = 0
-        pb.OzAspectRatio = 0.5F
-        Assert.Equal(New Size(100, 50), Select1(pb, rects, 10, 10, 110, 90).Size)
-        ' The height can not pass the image's: the width follows the limits _MakeAsp sets.
-        Assert.Equal(New Size(190, 95), Select1(pb, rects, 0, 0, 190, 99).Size)
-        Close(pb)
-    End Sub
-
-    <Fact>
-    Public Sub LimitedRectangleKeepsItsFixedCorner()
-        Dim rects As New List(Of Rectangle)
-        Dim pb As OzPB = Selecting(rects)
-        pb.OzMaximumWidth = 50
-        pb.OzMaximumHeight = 40
         ' Dragged up and to the left: the frame grows from the press point.
         Assert.Equal(New Rectangle(100, 40, 50, 40), Select1(pb, rects, 150, 80, 20, 10))
         ' Grip 0 pulled outward at the maximum: the bottom right corner stays, so the frame does.
@@ -97,7 +81,10 @@ Public Class SelectionTests
         pb.OzMaximumWidth = 0
         pb.OzMaximumHeight = 0
         pb.OzAspectRatio = 0.5F
+        Assert.Equal(New Size(100, 50), Select1(pb, rects, 10, 10, 110, 90).Size)
         Assert.Equal(New Rectangle(20, 10, 170, 85), Select1(pb, rects, 190, 95, 20, 40))
+        ' The height can not pass the image's: the width follows the limits _MakeAsp sets.
+        Assert.Equal(New Size(190, 95), Select1(pb, rects, 0, 0, 190, 99).Size)
         Close(pb)
     End Sub
 
