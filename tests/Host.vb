@@ -60,17 +60,18 @@ End Module
 ''' What a user does with mouse, keys and drops, sent through the controls' own On... methods.
 ''' </summary>
 Friend Module Input
-    Friend Sub Raise(ByVal c As Object, ByVal name As String, ByVal e As EventArgs)
+    ''' <summary>
+    ''' Without pump no message is handled, so what OzPB's worker reports through Invoke waits.
+    ''' </summary>
+    Friend Sub Raise(ByVal c As Object, ByVal name As String, ByVal e As EventArgs, Optional ByVal pump As Boolean = True)
         c.GetType().GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, New Object() {e})
-        Application.DoEvents()
+        If pump Then Application.DoEvents()
     End Sub
 
-    Friend Sub Drag(ByVal c As Control, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
-        ' OzPB's worker hears a release only while it waits, which it does again soon after the last.
-        Threading.Thread.Sleep(50)
-        Raise(c, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x1, y1, 0))
-        Raise(c, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, x2, y2, 0))
-        Raise(c, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, x2, y2, 0))
+    Friend Sub Drag(ByVal c As Control, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer, Optional ByVal pump As Boolean = True)
+        Raise(c, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x1, y1, 0), pump)
+        Raise(c, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, x2, y2, 0), pump)
+        Raise(c, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, x2, y2, 0), pump)
     End Sub
 
     Friend Sub Key(ByVal c As Control, ByVal k As Keys)

@@ -193,6 +193,28 @@ Public Class OzPBTests
             Assert.True(Near(b.GetPixel(45, 45), Color.Blue))
             Assert.True(Near(b.GetPixel(55, 55), Color.Red))
         End Using
+        ' Wider than the image: the whole width from its left edge, at scale 0.5, in a band
+        ' 25 px high centred at y = 38.
+        pb.OzDisplayRectangle = New Rectangle(0, 0, 400, 50)
+        Assert.Equal(New Rectangle(0, 0, 200, 50), shown)
+        Using b As Bitmap = Painted(pb)
+            Assert.True(Near(b.GetPixel(2, 40), Color.Blue))
+            Assert.True(Near(b.GetPixel(90, 50), Color.Red))
+        End Using
+        Close(pb)
+    End Sub
+
+    <Fact>
+    Public Sub RepaintLeavesTheFocusWithAnotherControl()
+        Dim pb As OzPB = NewPB(100, 100)
+        pb.OzImageFile = MakeImage("focus.png", 100, 100, Color.Red)
+        Dim tb As New TextBox With {.Left = 110}
+        pb.Parent.Controls.Add(tb)
+        tb.Focus()
+        Application.DoEvents()
+        pb.Invalidate()
+        Painted(pb).Dispose()
+        Assert.True(tb.Focused)
         Close(pb)
     End Sub
 

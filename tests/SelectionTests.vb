@@ -40,6 +40,25 @@ Public Class SelectionTests
     End Sub
 
     <Fact>
+    Public Sub ReleasesWhileTheWorkerIsBusyAreServedByTheirOwnControl()
+        Dim rectsA As New List(Of Rectangle)
+        Dim rectsB As New List(Of Rectangle)
+        Dim a As OzPB = Selecting(rectsA)
+        Dim b As OzPB = Selecting(rectsB)
+        ' Nothing is pumped, so b's worker waits in the Invoke of its first report while b's
+        ' second release and a's release arrive.
+        Drag(b, 10, 10, 40, 40, False)
+        Threading.Thread.Sleep(200)
+        Drag(b, 100, 50, 150, 80, False)
+        Drag(a, 20, 20, 60, 50, False)
+        Assert.True(WaitFor(Function() rectsB.Count = 2 AndAlso rectsA.Count = 1))
+        Assert.Equal(New Rectangle(100, 50, 50, 30), rectsB.Last)
+        Assert.Equal(New Rectangle(20, 20, 40, 30), rectsA.Single)
+        Close(a)
+        Close(b)
+    End Sub
+
+    <Fact>
     Public Sub PointModeTakesTwoClicks()
         Dim rects As New List(Of Rectangle)
         Dim pb As OzPB = Selecting(rects)

@@ -18,10 +18,10 @@ Partial Public Class OzPB
     Private _Sts As _StrcSts
     Private _WkSts As _StrcSts
     ''' <summary>
-    ''' Shared, so every OzPB instance pushes to and pops from this one stack. A Stack hands back
-    ''' the latest entry first.
+    ''' One stack per control, touched only under _LockObj1 by the UI thread that pushes and this
+    ''' control's worker that pops. A Stack hands back the latest entry first.
     ''' </summary>
-    Private Shared _Q_Point As New Stack(Of _StrcSts)
+    Private _Q_Point As New Stack(Of _StrcSts)
 
     ''' <summary>
     ''' Runs _BGW_DoWork, which rebuilds the selection or picture position off the UI thread.
@@ -1273,6 +1273,7 @@ Partial Public Class OzPB
                 Else
                     Exit Property
                 End If
+                If _CurBrush IsNot Nothing Then _CurBrush.Dispose()
                 _CurBrush = New SolidBrush(_GripCol)
                 _MakeModRect()
                 If _InPaint = False Then Invalidate()
@@ -1590,8 +1591,10 @@ Partial Public Class OzPB
                                             ' skipped.
                                             If hPic <> IntPtr.Zero AndAlso _WDst > 2 AndAlso _HDst > 2 Then
                                                 BitBlt(hdcg, _XDst, _YDst, _WDst, _HDst, hdcSource, _XSrc, _YSrc, SRCCOPY)
-                                                SelectObject(hPic, hBmp)
                                             End If
+                                            ' The previous object goes back into the DC, so the
+                                            ' copy is no longer selected when it is deleted.
+                                            If hPic <> IntPtr.Zero Then SelectObject(hdcSource, hPic)
                                             DeleteObject(hBmp)
                                         End If
                                         e.Graphics.ReleaseHdc(hdcg)
@@ -1658,7 +1661,10 @@ Partial Public Class OzPB
         Catch ex As Exception
             _LogOut(ex)
         Finally
-            If Me.InvokeRequired Then
+            ' Focus is taken only while no control of the form holds it, so a repaint does not
+            ' pull typing away from another control.
+            If Me.TopLevelControl IsNot Nothing AndAlso Me.TopLevelControl.ContainsFocus Then
+            ElseIf Me.InvokeRequired Then
                 Me.Invoke(New _Dlg(AddressOf _MeFocus))
             Else
                 _MeFocus()
@@ -1761,7 +1767,7 @@ Partial Public Class OzPB
                     If _hFile = New IntPtr(-1) Then Exit Sub
                     ' Protection 2 is PAGE_READONLY. A size of 0,0 maps the whole file.
                     Dim _hMap As Integer = CreateFileMapping(CInt(_hFile), 0, 2, 0, 0, "OrgImage")
-                    If _hMap <= 0 Then Exit Sub
+                    If _hMap <= 0 Then CloseHandle(CInt(_hFile)) : Exit Sub
                     ' The length is an Integer, so CInt throws OverflowException for files of 2 GB
                     ' or more, and the outer Catch logs it.
                     Dim _Len As Integer = CInt(FileLen(_LenFile))
@@ -1773,11 +1779,11 @@ Partial Public Class OzPB
                     Marshal.Copy(_pView, _Buf, 0, _Len)
                     UnmapViewOfFile(_pView)
                     CloseHandle(_hMap)
+                    CloseHandle(CInt(_hFile))
                     ' GDI+ needs the stream to stay open for the lifetime of the image, so this
                     ' MemoryStream is left for the image to keep alive.
                     Dim _MSBuf As New MemoryStream(_Buf)
                     _Img = Image.FromStream(_MSBuf)
-                    CloseHandle(CInt(_hFile))
                 Else
                     If _SpiEnb = True AndAlso Array.IndexOf(_SPIExtList, _Ext) > -1 Then
                         ' Plug-in images load only while _SpiEnb is set. Otherwise an extension
@@ -1831,6 +1837,8 @@ Partial Public Class OzPB
             Using _G As Graphics = Graphics.FromImage(_OrgBMP)
                 _G.DrawImage(_Img, 0, 0)
             End Using
+            ' _OrgBMP holds its own copy, so the decoded image is released.
+            _Img.Dispose()
             _OrgBMP.SetResolution(96, 96)
             ' A new image starts unscrolled, with the destination covering the whole control.
             _XSrc = 0
@@ -1855,11 +1863,10 @@ Partial Public Class OzPB
             Else
                 Exit Sub
             End If
-            ' The position is clamped before the size, using the requested width and height.
+            ' The position is clamped after the size, so a rectangle wider or taller than the
+            ' image starts at its edge.
             If _DspRect.X < 0 Then _DspRect.X = 0
             If _DspRect.Y < 0 Then _DspRect.Y = 0
-            If _DspRect.X + _DspRect.Width > _WOrg Then _DspRect.X = _WOrg - _DspRect.Width
-            If _DspRect.Y + _DspRect.Height > _HOrg Then _DspRect.Y = _HOrg - _DspRect.Height
             ' A width or height of 0, a negative one, or one larger than the image means the full
             ' image dimension.
             If _DspRect.Width > 0 AndAlso _DspRect.Width <= _WOrg Then
@@ -1870,6 +1877,8 @@ Partial Public Class OzPB
             Else
                 _DspRect.Height = _HOrg
             End If
+            If _DspRect.X + _DspRect.Width > _WOrg Then _DspRect.X = _WOrg - _DspRect.Width
+            If _DspRect.Y + _DspRect.Height > _HOrg Then _DspRect.Y = _HOrg - _DspRect.Height
             ' The tighter side decides. Example: image 1000x800, control 400x400, rectangle
             ' (100,100,500,250). Since 500/250 = 2 > 1, scale = 400/500 = 0.8. That gives source
             ' offset (80,80) and destination 400x200, placed at y = (400-200)/2 = 100 when centred
@@ -2184,9 +2193,9 @@ Partial Public Class OzPB
 
     ''' <summary>
     ''' Runs on the worker thread for the life of the control. Each pass blocks in Monitor.Wait
-    ''' until _Me_MouseUp pulses _LockObj1, then handles only the newest state on _Q_Point. A pulse
-    ''' sent while this loop is not waiting wakes nothing. A cancel request is seen only after the
-    ''' next wakeup.
+    ''' while _Q_Point is empty, until _Me_MouseUp pulses _LockObj1, then handles only the newest
+    ''' state on _Q_Point, so a release pushed while this loop was busy is handled on the next pass.
+    ''' A cancel request is seen only after the next wakeup.
     ''' </summary>
     Private Sub _BGW_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles _BGW.DoWork
         Dim _Exit As Boolean
@@ -2202,14 +2211,16 @@ Partial Public Class OzPB
                     Exit Sub
                 End If
                 SyncLock _LockObj1
-                    Monitor.Wait(_LockObj1)
+                    If _Q_Point.Count = 0 Then Monitor.Wait(_LockObj1)
                 End SyncLock
                 If _Q_Point.Count > 0 Then
                     ' Pop takes the most recent push and Clear drops any older ones, so a burst of
                     ' mouse-ups collapses into one rebuild.
-                    _Sts = _Q_Point.Pop
-                    _CurPoint = _Sts._CurrentPoint
-                    _Q_Point.Clear()
+                    SyncLock _LockObj1
+                        _Sts = _Q_Point.Pop
+                        _CurPoint = _Sts._CurrentPoint
+                        _Q_Point.Clear()
+                    End SyncLock
                     ' Selection work (drawing, moving or resizing the frame, placing points) comes
                     ' first. Moving the picture is handled only when none of those flags is set.
                     If _Sts._Make = True OrElse _Sts._MoveFrame = True OrElse _Sts._SizeChange = True OrElse _Sts._Point1st = True OrElse _Sts._Point2nd = True Then
@@ -2255,9 +2266,9 @@ Partial Public Class OzPB
                 End If
                 ' Clearing before the push leaves exactly this end state for the worker before it
                 ' is pulsed.
-                _Q_Point.Clear()
-                _Q_Point.Push(_WkSts)
                 SyncLock _LockObj1
+                    _Q_Point.Clear()
+                    _Q_Point.Push(_WkSts)
                     Monitor.Pulse(_LockObj1)
                 End SyncLock
                 If _Sts._Point1st = False Then _Sts._EndMake = True
