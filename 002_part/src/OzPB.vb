@@ -46,10 +46,10 @@ Partial Public Class OzPB
 
     'OPENŠÖ˜A
     Private Const CREATE_NEW = 1
-    Private Const CREATE_AllowAYS = 2
+    Private Const CREATE_ALWAYS = 2
     Private Const OPEN_EXISTING = 3
-    Private Const OPEN_AllowAYS = 4
-    Private Const TRUNCATE_EXSTING = 5
+    Private Const OPEN_ALWAYS = 4
+    Private Const TRUNCATE_EXISTING = 5
 
     'PROTECTŠÖ˜A
     Private Const PAGE_READONLY = &H2
