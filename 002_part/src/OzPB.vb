@@ -1760,19 +1760,17 @@ Partial Public Class OzPB
                     End If
                 End If
                 If Array.IndexOf(_ExtList, _Ext) > -1 Then
-                    ' Share mode 1 and disposition 3 are FILE_SHARE_READ and OPEN_EXISTING. Other
-                    ' readers may keep the file open, and a missing file fails instead of being
-                    ' created.
-                    _hFile = CreateFile(_SrcFile, GENERIC_READ, 1, 0, 3, 0, 0)
-                    If _hFile = New IntPtr(-1) Then Exit Sub
-                    ' Protection 2 is PAGE_READONLY. A size of 0,0 maps the whole file.
-                    Dim _hMap As Integer = CreateFileMapping(CInt(_hFile), 0, 2, 0, 0, "OrgImage")
+                    ' Other readers may keep the file open, and a missing file fails instead of
+                    ' being created.
+                    _hFile = CreateFile(_SrcFile, GENERIC_READ, FILE_SHARE_READ, 0, OPEN_EXISTING, 0, 0)
+                    If _hFile = New IntPtr(INVALID_HANDLE_VALUE) Then Exit Sub
+                    ' A size of 0,0 maps the whole file.
+                    Dim _hMap As Integer = CreateFileMapping(CInt(_hFile), 0, PAGE_READONLY, 0, 0, "OrgImage")
                     If _hMap <= 0 Then CloseHandle(CInt(_hFile)) : Exit Sub
                     ' The length is an Integer, so CInt throws OverflowException for files of 2 GB
                     ' or more, and the outer Catch logs it.
                     Dim _Len As Integer = CInt(FileLen(_LenFile))
-                    ' Access 4 is FILE_MAP_READ.
-                    Dim _pView As IntPtr = MapViewOfFile(_hMap, 4, 0, 0, _Len)
+                    Dim _pView As IntPtr = MapViewOfFile(_hMap, FILE_MAP_READ, 0, 0, _Len)
                     ReDim _Buf(_Len - 1)
                     ' The whole file is copied into managed memory, so the view, the mapping and
                     ' the file handle can all be closed and the file is not held open while shown.
@@ -1964,8 +1962,8 @@ Partial Public Class OzPB
             Dim _StrmPath As String = _File & ":Comment"
             ' Opened only to test whether the stream exists, and closed again before reading. With
             ' share mode 0 the test fails while another handle to the stream is open.
-            _hFile = CreateFile(_StrmName, GENERIC_READ, 0, 0, 3, 0, 0)
-            If _hFile <> New IntPtr(-1) Then
+            _hFile = CreateFile(_StrmName, GENERIC_READ, 0, 0, OPEN_EXISTING, 0, 0)
+            If _hFile <> New IntPtr(INVALID_HANDLE_VALUE) Then
                 CloseHandle(CInt(_hFile))
                 Dim _FSO As Scripting.FileSystemObject = New Scripting.FileSystemObject
                 ' TristateFalse opens the stream as ANSI text.
