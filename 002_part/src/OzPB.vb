@@ -1601,7 +1601,6 @@ Partial Public Class OzPB
                                     End If
                                     gmod.ReleaseHdc(hdcSource)
                                 End If
-                                gmod.Dispose()
                             End Using
                         Catch ex As Exception
                         End Try
@@ -1682,8 +1681,6 @@ Partial Public Class OzPB
             Dim _Img As Image = Nothing
             Dim _Buf(0) As Byte
             If _ImgFile = "" Then Exit Sub
-            If _Img IsNot Nothing Then _Img.Dispose()
-            _Img = Nothing
             If _ImgFile = "*" Then
                 If _SrcBMP IsNot Nothing AndAlso _InvalidImg = False Then
                 Else
@@ -1704,17 +1701,16 @@ Partial Public Class OzPB
             ElseIf _ImgFile = "#" Then
                 ' The clipboard is read again on every rebuild. If the clipboard has changed
                 ' since, a rotation or comment change shows the new clipboard image.
-                Dim _ClpImg As Image = Clipboard.GetImage
-                If _ClpImg Is Nothing Then Exit Sub
-                _Img = _ClpImg
+                _Img = Clipboard.GetImage
+                If _Img Is Nothing Then Exit Sub
             ElseIf _ImgFile.IndexOf("::") > -1 Then
                 If _AllowZip = False Then Exit Sub
                 Try
                     ' Text before the first "::" is the archive path.
                     Dim _ZipPath As String = _ImgFile.Substring(0, _ImgFile.IndexOf("::"))
                     Dim _EntryName As String = _ImgFile.Substring(_ImgFile.IndexOf("::") + 2)
-                    Using _ZipObj As Object = Ionic.Zip.ZipFile.Read(_ZipPath, _Opt)
-                        Dim _Entry As Ionic.Zip.ZipEntry = CType(_ZipObj(_EntryName), Ionic.Zip.ZipEntry)
+                    Using _ZipObj As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(_ZipPath, _Opt)
+                        Dim _Entry As Ionic.Zip.ZipEntry = _ZipObj(_EntryName)
                         ' A missing entry keeps the previous image.
                         If _Entry Is Nothing Then Exit Sub
                         Using _MS As New MemoryStream
@@ -1733,21 +1729,18 @@ Partial Public Class OzPB
                 Else
                     Exit Sub
                 End If
-                Dim _ExtChk As String = Path.GetExtension(_ImgFile).ToLower()
+                Dim _Ext As String = Path.GetExtension(_ImgFile).ToLower()
                 ' For a shortcut this tests the ".lnk" extension itself, so ".lnk" must be in one
                 ' of the lists for shortcuts to load.
-                If Array.IndexOf(_ExtList, _ExtChk) <> -1 OrElse Array.IndexOf(_SPIExtList, _ExtChk) <> -1 Then
+                If Array.IndexOf(_ExtList, _Ext) <> -1 OrElse Array.IndexOf(_SPIExtList, _Ext) <> -1 Then
                 Else
                     Exit Sub
                 End If
-                Dim _Ext As String = Path.GetExtension(_ImgFile).ToLower()
                 Dim _SrcFile As String = _ImgFile
-                Dim _LenFile As String = _ImgFile
                 If _Ext = ".lnk" Then
                     Dim _wsc As IWshRuntimeLibrary.IWshShortcut = CType(_Shell.CreateShortcut(_ImgFile), IWshRuntimeLibrary.IWshShortcut)
                     If File.Exists(_wsc.TargetPath) Then
                         _SrcFile = _wsc.TargetPath
-                        _LenFile = _SrcFile
                         If File.Exists(_SrcFile) AndAlso Path.GetFileName(_SrcFile).IndexOf(".") <> -1 Then
                         Else
                             Exit Sub
@@ -1769,7 +1762,7 @@ Partial Public Class OzPB
                     If _hMap <= 0 Then CloseHandle(CInt(_hFile)) : Exit Sub
                     ' The length is an Integer, so CInt throws OverflowException for files of 2 GB
                     ' or more, and the outer Catch logs it.
-                    Dim _Len As Integer = CInt(FileLen(_LenFile))
+                    Dim _Len As Integer = CInt(FileLen(_SrcFile))
                     Dim _pView As IntPtr = MapViewOfFile(_hMap, FILE_MAP_READ, 0, 0, _Len)
                     ReDim _Buf(_Len - 1)
                     ' The whole file is copied into managed memory, so the view, the mapping and
@@ -1958,11 +1951,10 @@ Partial Public Class OzPB
                 End Using
             End If
             ' "file:Comment" addresses an NTFS alternate data stream named Comment on that file.
-            Dim _StrmName As String = _File & ":Comment"
             Dim _StrmPath As String = _File & ":Comment"
             ' Opened only to test whether the stream exists, and closed again before reading. With
             ' share mode 0 the test fails while another handle to the stream is open.
-            _hFile = CreateFile(_StrmName, GENERIC_READ, 0, 0, OPEN_EXISTING, 0, 0)
+            _hFile = CreateFile(_StrmPath, GENERIC_READ, 0, 0, OPEN_EXISTING, 0, 0)
             If _hFile <> New IntPtr(INVALID_HANDLE_VALUE) Then
                 CloseHandle(CInt(_hFile))
                 Dim _FSO As Scripting.FileSystemObject = New Scripting.FileSystemObject
