@@ -15,7 +15,7 @@ Public Class Form1Tests
         f.TopMost = False
         f.Show()
         Application.DoEvents()
-        AddHandler Status1.TextChanged, Sub(s, e) status.Add(Status1.Text)
+        AddHandler StatusLabel.TextChanged, Sub(s, e) status.Add(StatusLabel.Text)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -35,7 +35,7 @@ Public Class Form1Tests
             Return Find(Of OzDirTreeView)("_TV")
         End Get
     End Property
-    Private ReadOnly Property Status1 As ToolStripItem
+    Private ReadOnly Property StatusLabel As ToolStripItem
         Get
             Return Find(Of StatusStrip)("_Sts").Items("_StsMsg")
         End Get

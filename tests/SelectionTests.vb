@@ -10,7 +10,7 @@ Public Class SelectionTests
         Return pb
     End Function
 
-    Private Function Select1(ByVal pb As OzPB, ByVal rects As List(Of Rectangle), ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer) As Rectangle
+    Private Function DragSelect(ByVal pb As OzPB, ByVal rects As List(Of Rectangle), ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer) As Rectangle
         Dim n As Integer = rects.Count
         Drag(pb, x1, y1, x2, y2)
         Assert.True(WaitFor(Function() rects.Count > n))
@@ -23,7 +23,7 @@ Public Class SelectionTests
         Dim pb As OzPB = Selecting(rects)
         pb.OzGripHandleColor = Color.Blue
         ' Dragged up and to the left.
-        Assert.Equal(New Rectangle(50, 20, 100, 60), Select1(pb, rects, 150, 80, 50, 20))
+        Assert.Equal(New Rectangle(50, 20, 100, 60), DragSelect(pb, rects, 150, 80, 50, 20))
         Assert.Equal(New Size(100, 60), pb.OzSelectedImage.Size)
         Using b As Bitmap = Painted(pb)
             Assert.Equal(Color.Red.ToArgb, b.GetPixel(70, 20).ToArgb)
@@ -66,7 +66,7 @@ Public Class SelectionTests
         Drag(pb, 20, 20, 20, 20)
         Assert.True(WaitFor(Function() Painted(pb).GetPixel(19, 19).ToArgb = Color.Red.ToArgb))
         Assert.Empty(rects)
-        Assert.Equal(New Rectangle(20, 20, 60, 40), Select1(pb, rects, 80, 60, 80, 60))
+        Assert.Equal(New Rectangle(20, 20, 60, 40), DragSelect(pb, rects, 80, 60, 80, 60))
         Close(pb)
     End Sub
 
@@ -74,13 +74,13 @@ Public Class SelectionTests
     Public Sub FrameMovesAndResizesInsideTheImage()
         Dim rects As New List(Of Rectangle)
         Dim pb As OzPB = Selecting(rects)
-        Select1(pb, rects, 50, 20, 150, 80)
-        Assert.Equal(New Rectangle(70, 30, 100, 60), Select1(pb, rects, 100, 50, 120, 60))
+        DragSelect(pb, rects, 50, 20, 150, 80)
+        Assert.Equal(New Rectangle(70, 30, 100, 60), DragSelect(pb, rects, 100, 50, 120, 60))
         ' Pushed back inside rather than cut.
-        Assert.Equal(New Rectangle(100, 40, 100, 60), Select1(pb, rects, 100, 50, 400, 300))
+        Assert.Equal(New Rectangle(100, 40, 100, 60), DragSelect(pb, rects, 100, 50, 400, 300))
         ' Grip 4, the bottom right corner, back in; grip 0, the top left one, out past the image.
-        Assert.Equal(New Rectangle(100, 40, 80, 50), Select1(pb, rects, 200, 100, 180, 90))
-        Assert.Equal(New Rectangle(0, 0, 180, 90), Select1(pb, rects, 100, 40, -50, -50))
+        Assert.Equal(New Rectangle(100, 40, 80, 50), DragSelect(pb, rects, 200, 100, 180, 90))
+        Assert.Equal(New Rectangle(0, 0, 180, 90), DragSelect(pb, rects, 100, 40, -50, -50))
         Close(pb)
     End Sub
 
@@ -92,18 +92,18 @@ Public Class SelectionTests
         pb.OzMinimumHeight = 30
         pb.OzMaximumWidth = 50
         pb.OzMaximumHeight = 40
-        Assert.Equal(New Size(30, 30), Select1(pb, rects, 10, 10, 20, 20).Size)
+        Assert.Equal(New Size(30, 30), DragSelect(pb, rects, 10, 10, 20, 20).Size)
         ' Dragged up and to the left: the frame grows from the press point.
-        Assert.Equal(New Rectangle(100, 40, 50, 40), Select1(pb, rects, 150, 80, 20, 10))
+        Assert.Equal(New Rectangle(100, 40, 50, 40), DragSelect(pb, rects, 150, 80, 20, 10))
         ' Grip 0 pulled outward at the maximum: the bottom right corner stays, so the frame does.
-        Assert.Equal(New Rectangle(100, 40, 50, 40), Select1(pb, rects, 100, 40, 80, 20))
+        Assert.Equal(New Rectangle(100, 40, 50, 40), DragSelect(pb, rects, 100, 40, 80, 20))
         pb.OzMaximumWidth = 0
         pb.OzMaximumHeight = 0
         pb.OzAspectRatio = 0.5F
-        Assert.Equal(New Size(100, 50), Select1(pb, rects, 10, 10, 110, 90).Size)
-        Assert.Equal(New Rectangle(20, 10, 170, 85), Select1(pb, rects, 190, 95, 20, 40))
+        Assert.Equal(New Size(100, 50), DragSelect(pb, rects, 10, 10, 110, 90).Size)
+        Assert.Equal(New Rectangle(20, 10, 170, 85), DragSelect(pb, rects, 190, 95, 20, 40))
         ' The height can not pass the image's: the width follows the limits _MakeAsp sets.
-        Assert.Equal(New Size(190, 95), Select1(pb, rects, 0, 0, 190, 99).Size)
+        Assert.Equal(New Size(190, 95), DragSelect(pb, rects, 0, 0, 190, 99).Size)
         Close(pb)
     End Sub
 
@@ -116,9 +116,9 @@ Public Class SelectionTests
         pb.OzAlignLeft = True
         pb.OzAlignTop = True
         pb.OzCurrentScale = 2
-        Assert.Equal(New Rectangle(5, 5, 20, 10), Select1(pb, rects, 10, 10, 50, 30))
+        Assert.Equal(New Rectangle(5, 5, 20, 10), DragSelect(pb, rects, 10, 10, 50, 30))
         Key(pb, Keys.Right)
-        Assert.Equal(New Rectangle(40, 30, 20, 10), Select1(pb, rects, 60, 60, 100, 80))
+        Assert.Equal(New Rectangle(40, 30, 20, 10), DragSelect(pb, rects, 60, 60, 100, 80))
         Close(pb)
     End Sub
 
@@ -144,7 +144,7 @@ Public Class SelectionTests
     Public Sub DroppedSelectionShowsOnAnotherControlOnly()
         Dim rects As New List(Of Rectangle)
         Dim source As OzPB = Selecting(rects)
-        Select1(source, rects, 0, 0, 20, 20)
+        DragSelect(source, rects, 0, 0, 20, 20)
         Dim target As OzPB = NewPB(100, 100)
         For Each pb As OzPB In {source, target}
             Dim data As New DataObject
@@ -171,11 +171,11 @@ Public Class SelectionTests
         pb.OzAllowCopyClipBoard = True
         Raise(pb.ContextMenuStrip, "OnOpening", New ComponentModel.CancelEventArgs)
         Assert.False(Menu(pb, "クリップボードにコピー").Enabled)
-        Select1(pb, rects, 10, 10, 50, 50)
+        DragSelect(pb, rects, 10, 10, 50, 50)
         Raise(pb.ContextMenuStrip, "OnOpening", New ComponentModel.CancelEventArgs)
         Assert.True(Menu(pb, "クリップボードにコピー").Enabled)
         ' A drag along one row leaves no area: the selection is discarded.
-        Assert.Equal(New Rectangle(0, 0, 0, 0), Select1(pb, rects, 60, 70, 160, 70))
+        Assert.Equal(New Rectangle(0, 0, 0, 0), DragSelect(pb, rects, 60, 70, 160, 70))
         Assert.Null(pb.OzSelectedImage)
         Raise(pb.ContextMenuStrip, "OnOpening", New ComponentModel.CancelEventArgs)
         Assert.False(Menu(pb, "クリップボードにコピー").Enabled)
